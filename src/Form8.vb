@@ -1,0 +1,161 @@
+Imports System.IO
+Imports System.Text
+Imports Microsoft.Win32
+
+Public Class Form8
+    Dim locX As String
+    Dim locY As String
+    Dim formNumber As String
+    Dim extraValue As String
+    Dim dai As String
+    Dim newmemo As Boolean
+
+    Private mousePoint As Point
+
+    Public Sub New()
+        InitializeComponent()
+        AddHandler Me.MouseDown, AddressOf Form8_MouseDown
+    End Sub
+
+    Private Sub Form8_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        count = 0
+    End Sub
+
+    Private Sub Form8_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
+        If (e.Button And Windows.Forms.MouseButtons.Left) = Windows.Forms.MouseButtons.Left Then
+            ' The window moves by the pointer's offset from mousePoint. Pressed at (10,10) and now
+            ' at (15,12), it shifts 5 right and 2 down.
+            Me.Left += e.X - mousePoint.X
+            Me.Top += e.Y - mousePoint.Y
+        End If
+    End Sub
+
+    Private Sub Form8_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+
+
+        Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん", True)
+        Dim fontname As String
+        Dim s As String
+
+        fontname = key.GetValue("fontname")
+        s = key.GetValue("fontsize")
+        'レジストリキーがなければ（最初から）
+        If fontname = "" Then
+        Else 'ある場合は書き込まれている内容を表示
+            ' An empty font name keeps the designer font.
+            TextBox1.Font = New Font(fontname, s)
+        End If
+
+        Form1.WindowState = FormWindowState.Minimized
+        Form1.ShowInTaskbar = False
+
+        Dim tempForm1 As New Form2
+        Dim tempForm2 As New Form3
+        Dim tempForm3 As New Form4
+        Dim tempForm4 As New Form5
+        Dim tempForm5 As New Form6
+        Dim tempForm6 As New Form7
+        Dim tempForm7 As New Form9
+        dai = texts & "\" & all & ".txt"
+        TextFile = New StreamReader(dai, System.Text.Encoding.Default)
+        TextBox1.Text = TextFile.ReadToEnd
+        ' Label1 keeps the text as loaded. It is the baseline for the change check and the
+        ' "before" part of the log.
+        Label1.Text = TextBox1.Text
+        TextFile.Close()
+        ' The note's text file is deleted as soon as it is read, so until Button1 writes it back
+        ' to the same path, the text exists only in this window.
+        File.Delete(dai)
+
+        Dim locationkey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" & all, False)
+        If locationkey Is Nothing Then
+            ' Without a per-note key, formNumber stays unset, so Button1 falls through to Form2.
+            Return
+        Else
+            TextBox2.Text = CInt(locationkey.GetValue("LocationX"))
+            TextBox3.Text = CInt(locationkey.GetValue("LocationY"))
+            TextBox4.Text = CInt(locationkey.GetValue("formname"))
+
+            locX = TextBox2.Text
+            locY = TextBox3.Text
+            formNumber = TextBox4.Text
+
+            ' Form1's boxes pass the position and form number to the note form shown by Button1.
+            ' Button1 clears them only after Show has run that form's Load.
+            Form1.TextBox2.Text = CInt(locationkey.GetValue("LocationX"))
+            Form1.TextBox3.Text = CInt(locationkey.GetValue("LocationY"))
+            Form1.TextBox4.Text = CInt(locationkey.GetValue("formname"))
+        End If
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        ' Any form number other than 3 to 7 or 9 shows Form2.
+        Dim tempForm1 As New Form2
+        Dim tempForm2 As New Form3
+        Dim tempForm3 As New Form4
+        Dim tempForm4 As New Form5
+        Dim tempForm5 As New Form6
+        Dim tempForm6 As New Form7
+        Dim tempForm7 As New Form9
+        Form1.TextBox1.Text = TextBox1.Text
+        If TextBox1.Text = Label1.Text Then
+            newmemo = False
+        Else
+            newmemo = True
+        End If
+
+        'フォームを作る↓
+        If formNumber = 2 Then
+            tempForm1.Show()
+        ElseIf formNumber = 3 Then
+            tempForm2.Show()
+
+        ElseIf formNumber = 4 Then
+            tempForm3.Show()
+
+        ElseIf formNumber = 5 Then
+            tempForm4.Show()
+
+        ElseIf formNumber = 6 Then
+            tempForm5.Show()
+
+        ElseIf formNumber = 7 Then
+            tempForm6.Show()
+
+        ElseIf formNumber = 9 Then
+            tempForm7.Show()
+        Else
+            tempForm1.Show()
+        End If
+
+        dai = texts & "\" & all & ".txt"
+        Dim TextFile As StreamWriter = New StreamWriter(dai, False, System.Text.Encoding.GetEncoding(932))
+        TextFile.Write(TextBox1.Text)
+        TextFile.Close()
+
+        ' A log entry is appended only when logging is checked and the text actually changed.
+        If Form1.ログをとるToolStripMenuItem.Checked = True And newmemo = True Then
+            Dim imcoming As String
+            imcoming = loglog + "\log.txt"
+            Dim sa As New DateTime
+            Dim TextFile2 As StreamWriter = New StreamWriter(imcoming, True, System.Text.Encoding.GetEncoding(932))
+            sa = DateTime.Now
+            TextFile2.Write(vbCrLf + "変更日")
+            TextFile2.Write(sa.ToString + vbCrLf)
+            TextFile2.Write("（変更前）" + vbCrLf + Label1.Text)
+            TextFile2.Write(vbCrLf + "（変更後）" + vbCrLf + TextBox1.Text + vbCrLf)
+            TextFile2.Close()
+        End If
+
+        Form1.TextBox1.Text = ""
+        Form1.TextBox2.Text = ""
+        Form1.TextBox3.Text = ""
+        Form1.TextBox4.Text = ""
+        Form1.TextBox5.Text = ""
+
+
+
+        Me.Close()
+    End Sub
+
+End Class
