@@ -248,7 +248,7 @@ Public Class Form1
                 'チェックに異常がなければ次の処理に入る
 
                 'テキストを開く StreamReaderを用意する（内容をメモリに取り込む）
-                Dim sr As New StreamReader(delfilename, System.Text.Encoding.Default)
+                Dim sr As New StreamReader(delfilename, Encoding.GetEncoding(932))
                 'ファイルの終わりまでテキストボックスに書き込む
                 TextBox1.Text = sr.ReadToEnd()
                 ' StreamReader を閉じる
@@ -268,11 +268,11 @@ Public Class Form1
 
                 If kz Is Nothing Then Exit Sub
 
-                ' CInt of a missing value gives 0. A note with no "formname" therefore matches no
+                ' CInt of a missing value gives 0. A note with no "FormName" therefore matches no
                 ' form below and is not shown.
                 TextBox2.Text = CInt(kz.GetValue("LocationX"))
                 TextBox3.Text = CInt(kz.GetValue("LocationY"))
-                TextBox4.Text = CInt(kz.GetValue("formname"))
+                TextBox4.Text = CInt(kz.GetValue("FormName"))
                 ' A missing "timertime" is stored back as an empty string rather than left out.
                 If kz.GetValue("timertime") = Nothing Then
                     TextBox5.Text = ""
@@ -317,7 +317,7 @@ Public Class Form1
 
                 regGetValue1.SetValue("LocationX", TextsX)
                 regGetValue1.SetValue("LocationY", TextsY)
-                regGetValue1.SetValue("formname", TextsName)
+                regGetValue1.SetValue("FormName", TextsName)
                 regGetValue1.SetValue("timertime", TextsTime)
 
                 ' TextsName is text, and VB converts it for the comparison. The values 2–7 and 9
@@ -369,7 +369,7 @@ Public Class Form1
         ' Label4 holds the number later mapped back to a note form. The picture index is one lower
         ' (2 → 1.png).
         Label4.Text = 2
-        PictureBox1.Image = Image.FromFile(Pictures + "\1.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/1.png")
 
     End Sub
 
@@ -382,7 +382,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 3
-        PictureBox1.Image = Image.FromFile(Pictures + "\2.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/2.png")
     End Sub
 
     Private Sub くろねこToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles くろねこToolStripMenuItem.Click
@@ -394,7 +394,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 4
-        PictureBox1.Image = Image.FromFile(Pictures + "\3.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/3.png")
     End Sub
 
     Private Sub 白黒ねこToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 白黒ねこToolStripMenuItem.Click
@@ -406,7 +406,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 5
-        PictureBox1.Image = Image.FromFile(Pictures + "\4.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/4.png")
     End Sub
 
     Private Sub おしゃべりねこToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles おしゃべりねこToolStripMenuItem.Click
@@ -418,7 +418,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 6
-        PictureBox1.Image = Image.FromFile(Pictures + "\5.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/5.png")
     End Sub
 
     Private Sub ななめねこToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ななめねこToolStripMenuItem.Click
@@ -430,7 +430,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = True
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 7
-        PictureBox1.Image = Image.FromFile(Pictures + "\6.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/6.png")
     End Sub
 
     Private Sub ぐっすりねこToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ぐっすりねこToolStripMenuItem.Click
@@ -442,7 +442,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = True
         Label4.Text = 9
-        PictureBox1.Image = Image.FromFile(Pictures + "\7.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/7.png")
 
     End Sub
 
@@ -486,6 +486,8 @@ Public Class Form1
             regKey.SetValue("Visible", "1")
         Else
         End If
+        ' Closed each tick, so the next tick reads what a second start has written since.
+        regKey.Close()
     End Sub
     Private Sub NotifyIcon1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NotifyIcon1.Click
         'タスクバーに表示する
@@ -601,7 +603,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 2
-        PictureBox1.Image = Image.FromFile(Pictures + "\1.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/1.png")
 
     End Sub
 
@@ -614,7 +616,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 3
-        PictureBox1.Image = Image.FromFile(Pictures + "\2.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/2.png")
     End Sub
 
     Private Sub くろねこToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles くろねこToolStripMenuItem1.Click
@@ -626,7 +628,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 4
-        PictureBox1.Image = Image.FromFile(Pictures + "\3.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/3.png")
     End Sub
 
     Private Sub 白黒ねこToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 白黒ねこToolStripMenuItem1.Click
@@ -638,7 +640,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 5
-        PictureBox1.Image = Image.FromFile(Pictures + "\4.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/4.png")
     End Sub
 
     Private Sub おしゃべりねこToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles おしゃべりねこToolStripMenuItem1.Click
@@ -650,7 +652,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 6
-        PictureBox1.Image = Image.FromFile(Pictures + "\5.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/5.png")
     End Sub
 
     Private Sub ななめねこToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ななめねこToolStripMenuItem1.Click
@@ -662,7 +664,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = True
         ぐっすりねこToolStripMenuItem.Checked = False
         Label4.Text = 7
-        PictureBox1.Image = Image.FromFile(Pictures + "\6.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/6.png")
     End Sub
 
     Private Sub ぐっすりねこToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ぐっすりねこToolStripMenuItem1.Click
@@ -674,7 +676,7 @@ Public Class Form1
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = True
         Label4.Text = 8
-        PictureBox1.Image = Image.FromFile(Pictures + "\7.png")
+        PictureBox1.Image = Image.FromFile(Pictures + "/7.png")
     End Sub
 
     Private Sub 楽天ショップToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 楽天ショップToolStripMenuItem.Click

@@ -74,6 +74,7 @@ Public Class Form2
         Else
             ' Both text boxes must hold whole numbers. An empty TextBox2 keeps the centered start
             ' position.
+            Me.StartPosition = FormStartPosition.Manual
             Me.Location = New Point(Form1.TextBox2.Text, Form1.TextBox3.Text)
         End If
         Me.ContextMenuStrip = ContextMenuStrip1
@@ -168,6 +169,10 @@ Public Class Form2
         Me.Close()
     End Sub
     Private mousePoint As Point
+    Private Sub Form2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        mousePoint = New Point(e.X, e.Y)
+    End Sub
+
     Private Sub Form2_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Label1.MouseMove, Me.MouseMove
         '左ボタンが押されている場合
 

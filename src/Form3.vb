@@ -68,6 +68,7 @@ Public Class Form3
 
         If Form1.TextBox2.Text = "" Then
         Else
+            Me.StartPosition = FormStartPosition.Manual
             Me.Location = New Point(Form1.TextBox2.Text, Form1.TextBox3.Text)
         End If
 
@@ -168,6 +169,10 @@ Public Class Form3
     End Sub
 
     Private mousePoint As Point
+    Private Sub Form3_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        mousePoint = New Point(e.X, e.Y)
+    End Sub
+
     Private Sub Form3_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove, Label1.MouseMove
         '移動中の処理（移動中のみ毎回呼ばれる）
         If (e.Button And System.Windows.Forms.MouseButtons.Left) = _

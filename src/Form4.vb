@@ -62,6 +62,7 @@ Public Class Form4
         If Form1.TextBox2.Text = ("") Then
 
         Else
+            Me.StartPosition = FormStartPosition.Manual
             Me.Location = New Point(CInt(Form1.TextBox2.Text), CInt(Form1.TextBox3.Text))
         End If
 

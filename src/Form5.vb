@@ -57,6 +57,7 @@ Public Class Form5
         Else
             ' TextBox2 and TextBox3 are converted implicitly to integers, so non-numeric text
             ' throws here.
+            Me.StartPosition = FormStartPosition.Manual
             Me.Location = New Point(Form1.TextBox2.Text, Form1.TextBox3.Text)
         End If
 

@@ -55,6 +55,7 @@ Public Class Form6
             ' Label2 must already hold the note name here. Setting Location fires LocationChanged,
             ' which writes the position under Label2.Text. Non-numeric text in TextBox2 or
             ' TextBox3 fails the conversion.
+            Me.StartPosition = FormStartPosition.Manual
             Me.Location = New Point(Form1.TextBox2.Text, Form1.TextBox3.Text)
         End If
 

@@ -74,6 +74,7 @@ Public Class Form7
         '前回の位置にして開ける
         If Form1.TextBox2.Text = "" Then
         Else
+            Me.StartPosition = FormStartPosition.Manual
             Me.Location = New Point(CInt(Form1.TextBox2.Text), CInt(Form1.TextBox3.Text))
         End If
 
@@ -198,6 +199,10 @@ Public Class Form7
     End Sub
 
     'マウスを動かし、左クリックなら移動する。
+    Private Sub Form7_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        mousePoint = New Point(e.X, e.Y)
+    End Sub
+
     Private Sub Form7_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove, Label1.MouseMove
         If (e.Button And MouseButtons.Left) = MouseButtons.Left Then
             ' Moving by the offset from the press point keeps that point under the cursor.

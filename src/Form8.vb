@@ -21,6 +21,10 @@ Public Class Form8
         count = 0
     End Sub
 
+    Private Sub Form8_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        mousePoint = New Point(e.X, e.Y)
+    End Sub
+
     Private Sub Form8_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
         If (e.Button And Windows.Forms.MouseButtons.Left) = Windows.Forms.MouseButtons.Left Then
             ' The window moves by the pointer's offset from mousePoint. Pressed at (10,10) and now
@@ -57,7 +61,7 @@ Public Class Form8
         Dim tempForm6 As New Form7
         Dim tempForm7 As New Form9
         dai = texts & "\" & all & ".txt"
-        TextFile = New StreamReader(dai, System.Text.Encoding.Default)
+        TextFile = New StreamReader(dai, System.Text.Encoding.GetEncoding(932))
         TextBox1.Text = TextFile.ReadToEnd
         ' Label1 keeps the text as loaded. It is the baseline for the change check and the
         ' "before" part of the log.
@@ -74,7 +78,7 @@ Public Class Form8
         Else
             TextBox2.Text = CInt(locationkey.GetValue("LocationX"))
             TextBox3.Text = CInt(locationkey.GetValue("LocationY"))
-            TextBox4.Text = CInt(locationkey.GetValue("formname"))
+            TextBox4.Text = CInt(locationkey.GetValue("FormName"))
 
             locX = TextBox2.Text
             locY = TextBox3.Text
@@ -84,7 +88,7 @@ Public Class Form8
             ' Button1 clears them only after Show has run that form's Load.
             Form1.TextBox2.Text = CInt(locationkey.GetValue("LocationX"))
             Form1.TextBox3.Text = CInt(locationkey.GetValue("LocationY"))
-            Form1.TextBox4.Text = CInt(locationkey.GetValue("formname"))
+            Form1.TextBox4.Text = CInt(locationkey.GetValue("FormName"))
         End If
     End Sub
 

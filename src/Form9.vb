@@ -73,6 +73,7 @@ Public Class Form9
         If Form1.TextBox2.Text = "" Then
         Else
             'Formの位置座標を設定する
+            Me.StartPosition = FormStartPosition.Manual
             Me.Location = New Point(Form1.TextBox2.Text, Form1.TextBox3.Text)
 
         End If
@@ -193,6 +194,10 @@ Public Class Form9
         reg.SetValue("LocationX", locaX)
         reg.SetValue("LocationY", locaY)
         reg.Close()
+    End Sub
+
+    Private Sub Form9_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        mousePoint = New Point(e.X, e.Y)
     End Sub
 
     Private Sub Form9_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove, Label1.MouseMove
