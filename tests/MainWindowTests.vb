@@ -2,10 +2,6 @@ Imports System.Reflection
 Imports MyForms = ねこまみれふせん.My.MyProject
 
 Public Class MainWindowTests
-    Private Shared Function Designs(f As Form1) As ToolStripMenuItem()
-        Return {f.ダンボールねこ１ToolStripMenuItem, f.ダンボールねこ２ToolStripMenuItem, f.くろねこToolStripMenuItem, f.白黒ねこToolStripMenuItem, f.おしゃべりねこToolStripMenuItem, f.ななめねこToolStripMenuItem, f.ぐっすりねこToolStripMenuItem}
-    End Function
-
     <Fact>
     Sub StartCreatesFolderLogAndKeyAndReadsCheckMarksBack()
         UI.Run(Sub()
@@ -57,7 +53,7 @@ Public Class MainWindowTests
     Sub DesignMenusCheckExactlyOneAndShowItsPicture()
         UI.Run(Sub()
                    Dim f = UI.Start()
-                   Dim items = Designs(f)
+                   Dim items = UI.Designs(f)
                    Dim pictureItems = f.ContextMenuStrip2.Items.OfType(Of ToolStripMenuItem).ToArray()
                    For i = 6 To 0 Step -1
                        For Each item In {items(i), pictureItems(i)}
@@ -75,13 +71,11 @@ Public Class MainWindowTests
     Sub EachDesignShowsItsFormAndRecordsItsNumber()
         UI.Run(Sub()
                    Dim f = UI.Start()
-                   Dim kinds = {GetType(Form2), GetType(Form3), GetType(Form4), GetType(Form5), GetType(Form6), GetType(Form7), GetType(Form9)}
-                   Dim numbers = {2, 3, 4, 5, 6, 7, 9}
                    For i = 0 To 6
-                       Dim note = UI.Paste(f, "note " & i, Designs(f)(i))
-                       Assert.IsType(kinds(i), note)
+                       Dim note = UI.Paste(f, "note " & i, UI.Designs(f)(i))
+                       Assert.IsType(UI.Kinds(i), note)
                        Assert.Equal(101 + i, UI.NoteNumber(note))
-                       Assert.Equal(CStr(numbers(i)), UI.NoteKey(101 + i).GetValue("FormName"))
+                       Assert.Equal(CStr(UI.Numbers(i)), UI.NoteKey(101 + i).GetValue("FormName"))
                    Next
                End Sub)
     End Sub
@@ -178,11 +172,11 @@ Public Class MainWindowTests
     <Fact>
     Sub QuitClosesWindowTrayIconAndShowRequest()
         UI.Run(Sub()
-                   For Each quit In {"すべて終了させるToolStripMenuItem", "付箋を終了するToolStripMenuItem1"}
+                   For i = 0 To 1
                        Dim f = UI.Restart()
                        Dim key = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん")
                        Assert.Equal("1", key.GetValue("Visible"))
-                       CType(GetType(Form1).GetField("_" & quit, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), ToolStripMenuItem).PerformClick()
+                       If i = 0 Then f.すべて終了させるToolStripMenuItem.PerformClick() Else f.付箋を終了するToolStripMenuItem1.PerformClick()
                        Assert.True(f.IsDisposed)
                        Assert.Null(key.GetValue("Visible"))
                        Assert.Null(f.NotifyIcon1.Icon)

@@ -1,11 +1,4 @@
 Public Class NoteTests
-    Private Shared ReadOnly Kinds As Type() = {GetType(Form2), GetType(Form3), GetType(Form4), GetType(Form5), GetType(Form6), GetType(Form7), GetType(Form9)}
-    Private Shared ReadOnly Numbers As Integer() = {2, 3, 4, 5, 6, 7, 9}
-
-    Private Shared Function Designs(f As Form1) As ToolStripMenuItem()
-        Return {f.ダンボールねこ１ToolStripMenuItem, f.ダンボールねこ２ToolStripMenuItem, f.くろねこToolStripMenuItem, f.白黒ねこToolStripMenuItem, f.おしゃべりねこToolStripMenuItem, f.ななめねこToolStripMenuItem, f.ぐっすりねこToolStripMenuItem}
-    End Function
-
     ' Writes a saved note as the program leaves it: its file and its key.
     Private Shared Sub Save(number As Integer, text As String, design As Integer, x As Integer, y As Integer, Optional alarm As String = Nothing)
         Directory.CreateDirectory(texts)
@@ -58,8 +51,8 @@ Public Class NoteTests
                    Dim ahead = DateTime.Now.AddDays(1).ToString("yyyy/MM/dd HH:mm")
                    Dim past = DateTime.Now.AddDays(-1).ToString("yyyy/MM/dd HH:mm")
                    For i = 0 To 6
-                       Save(101 + 2 * i, "ahead", Numbers(i), 0, 0, ahead)
-                       Save(102 + 2 * i, "past", Numbers(i), 0, 0, past)
+                       Save(101 + 2 * i, "ahead", UI.Numbers(i), 0, 0, ahead)
+                       Save(102 + 2 * i, "past", UI.Numbers(i), 0, 0, past)
                    Next
                    UI.Start()
                    For Each note In UI.Notes()
@@ -77,7 +70,7 @@ Public Class NoteTests
         UI.Run(Sub()
                    Dim f = UI.Start()
                    For i = 0 To 6
-                       Dim note = UI.Paste(f, "drag", Designs(f)(i))
+                       Dim note = UI.Paste(f, "drag", UI.Designs(f)(i))
                        For Each part As Control In {note, note.Controls("Label1")}
                            Dim start = note.Location
                            UI.Raise(part, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 10, 10, 0))
@@ -101,7 +94,7 @@ Public Class NoteTests
                    Dim f = UI.Start()
                    f.ログをとるToolStripMenuItem.PerformClick()
                    For i = 0 To 6
-                       Dim note = UI.Paste(f, "はがす" & i, Designs(f)(i))
+                       Dim note = UI.Paste(f, "はがす" & i, UI.Designs(f)(i))
                        Dim number = UI.NoteNumber(note)
                        UI.Menu(note, "この付箋を閉じる")
                        Assert.True(note.IsDisposed)
@@ -117,7 +110,7 @@ Public Class NoteTests
         UI.Run(Sub()
                    Dim f = UI.Start()
                    For i = 0 To 6
-                       Dim note = UI.Paste(f, "front", Designs(f)(i))
+                       Dim note = UI.Paste(f, "front", UI.Designs(f)(i))
                        UI.Menu(note, "最前面に表示")
                        Assert.True(note.TopMost)
                        UI.Menu(note, "最背面に表示")
@@ -132,10 +125,10 @@ Public Class NoteTests
                    Dim f = UI.Start()
                    f.ログをとるToolStripMenuItem.PerformClick()
                    For i = 0 To 6
-                       Dim note = UI.Paste(f, "前" & i, Designs(f)(i))
+                       Dim note = UI.Paste(f, "前" & i, UI.Designs(f)(i))
                        Dim number = UI.NoteNumber(note)
                        note.Location = New Point(20 + i, 30)
-                       Designs(f)(0).PerformClick()
+                       UI.Designs(f)(0).PerformClick()
                        Dim open As Action(Of Form) = Sub(n) UI.Menu(n, "内容の変更")
                        For Each way In {open, Sub(n As Form) UI.Raise(n, "OnDoubleClick", EventArgs.Empty), Sub(n As Form) UI.Raise(n.Controls("Label1"), "OnDoubleClick", EventArgs.Empty)}
                            Dim before = UI.NoteText(note)
@@ -147,7 +140,7 @@ Public Class NoteTests
                            edit.TextBox1.Text = "後" & i
                            edit.Button1.PerformClick()
                            note = UI.Notes().Last()
-                           Assert.IsType(Kinds(i), note)
+                           Assert.IsType(UI.Kinds(i), note)
                            Assert.Equal(number, UI.NoteNumber(note))
                            Assert.Equal(New Point(20 + i, 30), note.Location)
                            Assert.Equal("後" & i, UI.NoteText(note))
@@ -166,7 +159,7 @@ Public Class NoteTests
         UI.Run(Sub()
                    Dim f = UI.Start()
                    For i = 0 To 6
-                       Dim note = UI.Paste(f, "alarm", Designs(f)(i))
+                       Dim note = UI.Paste(f, "alarm", UI.Designs(f)(i))
                        Dim key = UI.NoteKey(UI.NoteNumber(note))
                        UI.Menu(note, "タイマー")
                        Application.OpenForms.OfType(Of Form10).Single().Close()

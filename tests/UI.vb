@@ -98,6 +98,13 @@ Friend Module UI
         GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {e})
     End Sub
 
+    ' The seven designs: the design menu's items, the note forms they show and their numbers.
+    Function Designs(f As Form1) As ToolStripMenuItem()
+        Return {f.ダンボールねこ１ToolStripMenuItem, f.ダンボールねこ２ToolStripMenuItem, f.くろねこToolStripMenuItem, f.白黒ねこToolStripMenuItem, f.おしゃべりねこToolStripMenuItem, f.ななめねこToolStripMenuItem, f.ぐっすりねこToolStripMenuItem}
+    End Function
+    Public ReadOnly Kinds As Type() = {GetType(Form2), GetType(Form3), GetType(Form4), GetType(Form5), GetType(Form6), GetType(Form7), GetType(Form9)}
+    Public ReadOnly Numbers As Integer() = {2, 3, 4, 5, 6, 7, 9}
+
     Function LogFile() As String
         Return Path.Combine(loglog, "log.txt")
     End Function
