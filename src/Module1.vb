@@ -2,8 +2,9 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 
 Module Module1
-    ' 1 while Form8 reopens an existing note; all then holds that note's number.
+    ' 1 while Form8 reopens an existing note.
     Public count As Integer
+    ' The note number a note hands to Form8 and Form10.
     Public all As String
     ' The newest note's number. The first note pasted becomes 101.
     Public aika As Integer = 100
