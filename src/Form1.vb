@@ -727,11 +727,12 @@ Public Class Form1
 
         fontDialog1.FixedPitchOnly = False
 
-        Dim regKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん", True)
-
         If fontDialog1.ShowDialog() = DialogResult.OK Then
             '選択されたフォントを表示する
             Me.TextBox1.Font = fontDialog1.Font
+
+            ' Opened only after the dialog: Timer1 closes the key of this name on each tick.
+            Dim regKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん", True)
 
             ' regKeyにフォントを記録する
             regKey.SetValue("fontname", fontDialog1.Font.Name)

@@ -75,14 +75,19 @@ Friend Module UI
         End While
     End Sub
 
-    ' Answers the modal dialogs that come next, one button each, and keeps what each said.
+    ' Answers the modal dialogs that come next, one button each, and keeps what each said. As a
+    ' person would, it leaves each dialog open for a second, so Form1's Timer1 (500 ms) ticks.
     Sub Answer(ParamArray buttons As String())
         Dim queue As New Queue(Of String)(buttons)
         Dim last As Form = Nothing
+        Dim seen As Form = Nothing
+        Dim since As DateTime
         Dim t As New System.Windows.Forms.Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
                                Dim d = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal)
                                If d Is Nothing OrElse d Is last Then Return
+                               If d IsNot seen Then seen = d : since = DateTime.Now
+                               If DateTime.Now < since.AddSeconds(1) Then Return
                                last = d
                                Dim text = d.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                If text IsNot Nothing Then Said.Add(CStr(text.GetValue(d)))
