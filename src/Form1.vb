@@ -266,10 +266,11 @@ Public Class Form1
                 Dim kz As RegistryKey = Registry.CurrentUser.OpenSubKey( _
                     "Software\ねこまみれふせん\" & DeleteKeys, False)
 
-                If kz Is Nothing Then Exit Sub
+                ' A file with no subkey left to pair with keeps its text: an empty subkey stands in.
+                If kz Is Nothing Then kz = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & DeleteKeys)
 
-                ' CInt of a missing value gives 0. A note with no "FormName" therefore matches no
-                ' form below and is not shown.
+                ' CInt of a missing value gives 0. A note with no "FormName" therefore comes back in
+                ' the first design below, as Form8 shows a note without one.
                 TextBox2.Text = CInt(kz.GetValue("LocationX"))
                 TextBox3.Text = CInt(kz.GetValue("LocationY"))
                 TextBox4.Text = CInt(kz.GetValue("FormName"))
@@ -342,6 +343,8 @@ Public Class Form1
 
                 ElseIf TextsName = 9 Then
                     y88.Show()
+                Else
+                    f88.Show()
                 End If
 
                 TextBox1.Clear()
@@ -675,7 +678,7 @@ Public Class Form1
         おしゃべりねこToolStripMenuItem.Checked = False
         ななめねこToolStripMenuItem.Checked = False
         ぐっすりねこToolStripMenuItem.Checked = True
-        Label4.Text = 8
+        Label4.Text = 9
         PictureBox1.Image = Image.FromFile(Pictures + "/7.png")
     End Sub
 

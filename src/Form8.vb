@@ -67,9 +67,6 @@ Public Class Form8
         ' "before" part of the log.
         Label1.Text = TextBox1.Text
         TextFile.Close()
-        ' The note's text file is deleted as soon as it is read, so until Button1 writes it back
-        ' to the same path, the text exists only in this window.
-        File.Delete(dai)
 
         Dim locationkey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" & all, False)
         If locationkey Is Nothing Then
@@ -133,6 +130,8 @@ Public Class Form8
         End If
 
         dai = texts & "\" & all & ".txt"
+        ' The note's file keeps the text read at Load until the new text replaces it here.
+        File.Delete(dai)
         Dim TextFile As StreamWriter = New StreamWriter(dai, False, System.Text.Encoding.GetEncoding(932))
         TextFile.Write(TextBox1.Text)
         TextFile.Close()

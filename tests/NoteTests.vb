@@ -42,6 +42,13 @@ Public Class NoteTests
                    Assert.Equal("7", UI.NoteKey(103).GetValue("FormName"))
                    Assert.Null(UI.NoteKey(115))
                    Assert.Equal(104, UI.NoteNumber(UI.Paste(f, "d")))
+
+                   ' Files with no key left to pair with keep their text and come back too.
+                   File.WriteAllText(UI.NoteFile(120), "e", UI.Cp932)
+                   File.WriteAllText(UI.NoteFile(121), "f", UI.Cp932)
+                   UI.Restart()
+                   Assert.Equal({"a", "b", "c", "d", "e", "f"}, UI.Notes().Select(AddressOf UI.NoteText))
+                   Assert.Equal("f", File.ReadAllText(UI.NoteFile(106), UI.Cp932))
                End Sub)
     End Sub
 
@@ -151,6 +158,11 @@ Public Class NoteTests
                        Assert.Matches("\r\n変更日[^\r\n]+\r\n（変更前）\r\n前" & i & "\r\n（変更後）\r\n後" & i & "\r\n$", log)
                        Assert.Equal(i + 1, log.Split({"変更日"}, StringSplitOptions.None).Length - 1)
                    Next
+
+                   ' Quitting while the edit window is open keeps the note as it was.
+                   UI.Raise(UI.Notes().Last(), "OnDoubleClick", EventArgs.Empty)
+                   UI.Restart()
+                   Assert.Equal("後6", UI.NoteText(UI.Notes().Last()))
                End Sub)
     End Sub
 
