@@ -65,6 +65,7 @@ Public Class Form2
         Label1.Text = Form1.TextBox1.Text
 
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" + Label2.Text)
+        reg.Close()
 
         Dim hWndProgman As IntPtr
         Dim hWndTray As IntPtr
@@ -121,6 +122,7 @@ Public Class Form2
                 Timer1.Start()
             End If
         End If
+        reg.Close()
 
     End Sub
 
@@ -293,6 +295,7 @@ Public Class Form2
             MsgBox("タイマーで設定した時間が来ました。")
 
         End If
+        reg1.Close()
 
     End Sub
 End Class

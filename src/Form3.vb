@@ -65,6 +65,7 @@ Public Class Form3
         Label1.Text = Form1.TextBox1.Text
 
         reg = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & Label2.Text)
+        reg.Close()
 
         If Form1.TextBox2.Text = "" Then
         Else
@@ -116,6 +117,7 @@ Public Class Form3
                 Timer1.Start()
             End If
         End If
+        reg.Close()
 
     End Sub
 
@@ -276,6 +278,7 @@ Public Class Form3
             regKey.DeleteValue("timertime")
             MsgBox("タイマーで設定した時間が来ました。")
         End If
+        regKey.Close()
     End Sub
 
     Private Sub タイマーToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles タイマーToolStripMenuItem.Click

@@ -58,6 +58,7 @@ Public Class Form4
         ' Label2.Text is this note's identity. It names both its registry subkey and its text
         ' file.
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & Label2.Text)
+        reg.Close()
 
         If Form1.TextBox2.Text = ("") Then
 
@@ -122,6 +123,7 @@ Public Class Form4
             End If
 
         End If
+        reg.Close()
 
     End Sub
 
@@ -280,7 +282,7 @@ Public Class Form4
 
         Label5.Text = timertimeNOW
 
-        Label6.Text = regsub.GetValue("timertime", False)
+        Label6.Text = regsub.GetValue("timertime", "")
 
         If Label6.Text = ("") Then
         Else
@@ -312,6 +314,7 @@ Public Class Form4
             MsgBox("タイマーで設定した時間が来ました。")
 
         End If
+        regsub.Close()
     End Sub
 
 

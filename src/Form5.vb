@@ -51,6 +51,7 @@ Public Class Form5
 
         Label1.Text = Form1.TextBox1.Text
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" + Label2.Text)
+        reg.Close()
 
         If Form1.TextBox2.Text = "" Then
 
@@ -109,6 +110,7 @@ Public Class Form5
                 Timer1.Start()
             End If
         End If
+        reg.Close()
     End Sub
 
     Private Sub この付箋を閉じるToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles この付箋を閉じるToolStripMenuItem.Click
@@ -269,6 +271,7 @@ Public Class Form5
             regs.DeleteValue("timertime")
             MsgBox("タイマーで設定した時間が来ました。")
         End If
+        regs.Close()
     End Sub
 
     Private Sub タイマーToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles タイマーToolStripMenuItem.Click

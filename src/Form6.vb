@@ -48,6 +48,7 @@ Public Class Form6
         Label1.Text = Form1.TextBox1.Text
         'レジストリの中身
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" + Label2.Text)
+        reg.Close()
 
         '座標が代入されていれば移動
         If Form1.TextBox2.Text = "" Then
@@ -106,10 +107,12 @@ Public Class Form6
                 '期間が過ぎていたとき
                 Dim moji As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" + Label2.Text, True)
                 moji.SetValue("timertime", "")
+                moji.Close()
             Else
                 Timer1.Start()
             End If
         End If
+        reg.Close()
 
     End Sub
 
@@ -276,6 +279,7 @@ Public Class Form6
             moji5.DeleteValue("timertime")
             MsgBox("タイマーで設定した時間が来ました。")
         End If
+        moji5.Close()
     End Sub
 
     Private Sub タイマーToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles タイマーToolStripMenuItem.Click

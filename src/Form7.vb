@@ -69,6 +69,7 @@ Public Class Form7
 
         'レジストリに値を作成または開く(開く場合書き込み可能で開く)
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & Label2.Text)
+        reg.Close()
 
 
         '前回の位置にして開ける
@@ -134,6 +135,7 @@ Public Class Form7
                 Timer1.Start()
             End If
         End If
+        reg.Close()
     End Sub
 
     Private Sub この付箋を閉じるToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles この付箋を閉じるToolStripMenuItem.Click
@@ -315,6 +317,7 @@ Public Class Form7
             MsgBox("タイマーで設定した時間が来ました。")
 
         End If
+        regkey.Close()
 
     End Sub
 

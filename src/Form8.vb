@@ -43,6 +43,7 @@ Public Class Form8
 
         fontname = key.GetValue("fontname")
         s = key.GetValue("fontsize")
+        key.Close()
         'レジストリキーがなければ（最初から）
         If fontname = "" Then
         Else 'ある場合は書き込まれている内容を表示
@@ -86,6 +87,7 @@ Public Class Form8
             Form1.TextBox2.Text = CInt(locationkey.GetValue("LocationX"))
             Form1.TextBox3.Text = CInt(locationkey.GetValue("LocationY"))
             Form1.TextBox4.Text = CInt(locationkey.GetValue("FormName"))
+            locationkey.Close()
         End If
     End Sub
 

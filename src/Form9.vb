@@ -68,6 +68,7 @@ Public Class Form9
         '*ここにレジストリを読み込む*
         '***************************
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & Label2.Text)
+        reg.Close()
         'レジストリを読み込む
         'レジストリに保存されているFormの位置座標を得る
         If Form1.TextBox2.Text = "" Then
@@ -135,6 +136,7 @@ Public Class Form9
             End If
 
         End If
+        reg.Close()
 
 
     End Sub
@@ -312,6 +314,7 @@ Public Class Form9
 
         Else
         End If
+        keyCU.Close()
     End Sub
 
     Private Sub タイマーToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles タイマーToolStripMenuItem.Click
