@@ -18,13 +18,13 @@ Public Class Form1
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim FileName As String
         'フォームを生成する
-        Dim f As New Form2()
-        Dim q As New Form3()
-        Dim w As New Form4()
-        Dim e1 As New Form5()
-        Dim r As New Form6()
-        Dim t As New Form7()
-        Dim y As New Form9()
+        Dim frm2 As New Form2()
+        Dim frm3 As New Form3()
+        Dim frm4 As New Form4()
+        Dim frm5 As New Form5()
+        Dim frm6 As New Form6()
+        Dim frm7 As New Form7()
+        Dim frm9 As New Form9()
 
         ' The counter is raised before it is used. After a restore that reached 103, the next note
         ' is saved as 104.txt.
@@ -33,19 +33,19 @@ Public Class Form1
         ' The design menu handlers keep exactly one item checked. If none were checked, no form
         ' would show but the note file would still be written.
         If ダンボールねこ１ToolStripMenuItem.Checked = True Then
-            f.Show()
+            frm2.Show()
         ElseIf ダンボールねこ２ToolStripMenuItem.Checked = True Then
-            q.Show()
+            frm3.Show()
         ElseIf くろねこToolStripMenuItem.Checked = True Then
-            w.Show()
+            frm4.Show()
         ElseIf 白黒ねこToolStripMenuItem.Checked = True Then
-            e1.Show()
+            frm5.Show()
         ElseIf おしゃべりねこToolStripMenuItem.Checked = True Then
-            r.Show()
+            frm6.Show()
         ElseIf ななめねこToolStripMenuItem.Checked = True Then
-            t.Show()
+            frm7.Show()
         ElseIf ぐっすりねこToolStripMenuItem.Checked = True Then
-            y.Show()
+            frm9.Show()
         End If
 
         ' One file per note, named by the counter, for example texts\104.txt.
@@ -64,21 +64,21 @@ Public Class Form1
         objStreamWriter.Close()
 
         If ログをとるToolStripMenuItem.Checked = True Then
-            Dim FileNamell As String
-            FileNamell = loglog + "\log.txt"
+            Dim LogFileName As String
+            LogFileName = loglog + "\log.txt"
 
-            Dim objStreamWriterll As StreamWriter
+            Dim objLogWriter As StreamWriter
             ' True appends, so every note adds an entry to the one log file.
-            objStreamWriterll = New StreamWriter(FileNamell, True, Encoding.GetEncoding(932))
+            objLogWriter = New StreamWriter(LogFileName, True, Encoding.GetEncoding(932))
 
-            Dim i3 As DateTime = DateTime.Now()
+            Dim nowtime As DateTime = DateTime.Now()
 
             ' Each entry is a blank line, then "開始日" with the current time, then the note text.
-            objStreamWriterll.Write(vbCrLf + "開始日")
-            objStreamWriterll.Write(i3.ToString() + vbCrLf)
-            objStreamWriterll.Write(TextBox1.Text + vbCrLf) 'テキストボックスの内容をログファイルに書き込む
+            objLogWriter.Write(vbCrLf + "開始日")
+            objLogWriter.Write(nowtime.ToString() + vbCrLf)
+            objLogWriter.Write(TextBox1.Text + vbCrLf) 'テキストボックスの内容をログファイルに書き込む
             'ファイルに書き込む
-            objStreamWriterll.Close()
+            objLogWriter.Close()
 
         End If
 
@@ -116,8 +116,8 @@ Public Class Form1
         Dim fontsizes As String
         Dim ix As Integer
         Dim TextsX, TextsY, TextsName, TextsTime As String
-        Dim fnumdayay As Integer
-        Dim iflogg As Integer
+        Dim fileCount As Integer
+        Dim logSetting As Integer
 
         ' CreateSubKey opens the key for writing, creating it on the first run.
         Dim regKey As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん")
@@ -168,15 +168,15 @@ Public Class Form1
 
         ' A missing "log" value converts to 0, so logging stays off until the menu item is turned
         ' on.
-        iflogg = regGetValue.GetValue("log")
-        If iflogg = 0 Then
+        logSetting = regGetValue.GetValue("log")
+        If logSetting = 0 Then
             ログをとるToolStripMenuItem.Checked = False
         Else
             ログをとるToolStripMenuItem.Checked = True
         End If
 
 
-        Dim objStreamWriterlololog As StreamWriter
+        Dim objLogWriter As StreamWriter
 
         '出力するファイルが存在するか？
         If File.Exists(loglog + "\log.txt") Then
@@ -190,30 +190,24 @@ Public Class Form1
 
             ' "Shift_Jis" is the same encoding as code page 932 used elsewhere. Opening and
             ' closing only creates an empty log.
-            objStreamWriterlololog = New StreamWriter(loglog + "\log.txt", True, Encoding.GetEncoding("Shift_Jis"))
+            objLogWriter = New StreamWriter(loglog + "\log.txt", True, Encoding.GetEncoding("Shift_Jis"))
 
-            objStreamWriterlololog.Close()
+            objLogWriter.Close()
 
 
         End If
 
-        fPath = System.Reflection.Assembly.GetExecutingAssembly().Location
-
         fPath = My.Application.Info.DirectoryPath
         fPath = fPath + "\"
 
-        Label2.Text = fPath
-
-        fPath = Label2.Text
-
-        Dim xKeys As RegistryKey
+        Dim runKey As RegistryKey
         'キーが存在しないときは作成する
-        xKeys = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run")
+        runKey = Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run")
 
         ' The Run entry's presence decides the check mark. Changing Checked raises
         ' CheckStateChanged, which rewrites or deletes the entry to match.
-        Dim sgm1 As String = xKeys.GetValue("ねこまみれふせん")
-        If sgm1 Is Nothing Then
+        Dim runEntry As String = runKey.GetValue("ねこまみれふせん")
+        If runEntry Is Nothing Then
             パソコン起動時に立ち上げるToolStripMenuItem.Checked = False
 
         Else
@@ -229,17 +223,17 @@ Public Class Form1
             '								   パス 　　検索パターン      サブフォルダ
             Dim fileNames As String() = Directory.GetFiles(texts, "*", System.IO.SearchOption.AllDirectories)
             ListBox1.Items.AddRange(fileNames)
-            fnumdayay = ListBox1.Items.Count
+            fileCount = ListBox1.Items.Count
 
-            For ix = 0 To fnumdayay - 1
+            For ix = 0 To fileCount - 1
                 Dim delfilename As String '消すファイル名です
-                Dim f88 As New Form2()
-                Dim q88 As New Form3()
-                Dim w88 As New Form4()
-                Dim e88 As New Form5()
-                Dim r88 As New Form6()
-                Dim t88 As New Form7()
-                Dim y88 As New Form9()
+                Dim frm2 As New Form2()
+                Dim frm3 As New Form3()
+                Dim frm4 As New Form4()
+                Dim frm5 As New Form5()
+                Dim frm6 As New Form6()
+                Dim frm7 As New Form7()
+                Dim frm9 As New Form9()
                 delfilename = ListBox1.Items(ix)
                 'ファイルがあるかどうかチェック
                 If Not File.Exists(delfilename) Then
@@ -263,22 +257,22 @@ Public Class Form1
                     DeleteKeys = 0
                 End Try
 
-                Dim kz As RegistryKey = Registry.CurrentUser.OpenSubKey( _
+                Dim noteKey As RegistryKey = Registry.CurrentUser.OpenSubKey( _
                     "Software\ねこまみれふせん\" & DeleteKeys, False)
 
                 ' A file with no subkey left to pair with keeps its text: an empty subkey stands in.
-                If kz Is Nothing Then kz = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & DeleteKeys)
+                If noteKey Is Nothing Then noteKey = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & DeleteKeys)
 
                 ' CInt of a missing value gives 0. A note with no "FormName" therefore comes back in
                 ' the first design below, as Form8 shows a note without one.
-                TextBox2.Text = CInt(kz.GetValue("LocationX"))
-                TextBox3.Text = CInt(kz.GetValue("LocationY"))
-                TextBox4.Text = CInt(kz.GetValue("FormName"))
+                TextBox2.Text = CInt(noteKey.GetValue("LocationX"))
+                TextBox3.Text = CInt(noteKey.GetValue("LocationY"))
+                TextBox4.Text = CInt(noteKey.GetValue("FormName"))
                 ' A missing "timertime" is stored back as an empty string rather than left out.
-                If kz.GetValue("timertime") = Nothing Then
+                If noteKey.GetValue("timertime") = Nothing Then
                     TextBox5.Text = ""
                 Else
-                    TextBox5.Text = kz.GetValue("timertime")
+                    TextBox5.Text = noteKey.GetValue("timertime")
                 End If
 
                 TextsX = TextBox2.Text
@@ -295,20 +289,20 @@ Public Class Form1
                 ' file and one subkey under its new number.
                 Registry.CurrentUser.DeleteSubKeyTree("Software\ねこまみれふせん\" & DeleteKeys)
 
-                Dim FileNamell As String
-                FileNamell = texts + "\" & aika & ".txt"
+                Dim NewFileName As String
+                NewFileName = texts + "\" & aika & ".txt"
 
 
-                Dim objStreamWriterll As StreamWriter
-                objStreamWriterll = New StreamWriter(FileNamell, False, Encoding.GetEncoding(932))
+                Dim objStreamWriter As StreamWriter
+                objStreamWriter = New StreamWriter(NewFileName, False, Encoding.GetEncoding(932))
 
                 '出力するテキストファイルが存在しないときは、テキストファイルを生成する
 
                 '書き込む
-                objStreamWriterll.Write(TextBox1.Text)
+                objStreamWriter.Write(TextBox1.Text)
 
                 'ファイルに書き込む
-                objStreamWriterll.Close()
+                objStreamWriter.Close()
 
 
                 Dim regGetValue1 As RegistryKey = Registry.CurrentUser.CreateSubKey( _
@@ -324,27 +318,27 @@ Public Class Form1
                 ' TextsName is text, and VB converts it for the comparison. The values 2–7 and 9
                 ' are the numbers the design menus put in Label4.
                 If TextsName = 2 Then
-                    f88.Show()
+                    frm2.Show()
 
                 ElseIf TextsName = 3 Then
-                    q88.Show()
+                    frm3.Show()
 
                 ElseIf TextsName = 4 Then
-                    w88.Show()
+                    frm4.Show()
 
                 ElseIf TextsName = 5 Then
-                    e88.Show()
+                    frm5.Show()
 
                 ElseIf TextsName = 6 Then
-                    r88.Show()
+                    frm6.Show()
 
                 ElseIf TextsName = 7 Then
-                    t88.Show()
+                    frm7.Show()
 
                 ElseIf TextsName = 9 Then
-                    y88.Show()
+                    frm9.Show()
                 Else
-                    f88.Show()
+                    frm2.Show()
                 End If
 
                 TextBox1.Clear()
@@ -478,10 +472,10 @@ Public Class Form1
                 RegistryKeyPermissionCheck.Default)
 
         '表示要求を取得する
-        Dim aikya As Integer = regKey.GetValue("Visible")
+        Dim showRequest As Integer = regKey.GetValue("Visible")
         ' A missing "Visible" value also converts to 0, so it restores the window the same way.
         ' Writing "1" back makes each request act once.
-        If aikya = 0 Then
+        If showRequest = 0 Then
             'タスクバーに表示する
             Me.ShowInTaskbar = True
             'フォームを通常の大きさに戻す
