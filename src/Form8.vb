@@ -39,28 +39,21 @@ Public Class Form8
 
         Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん", True)
         Dim fontname As String
-        Dim s As String
+        Dim fontsize As String
 
         fontname = key.GetValue("fontname")
-        s = key.GetValue("fontsize")
+        fontsize = key.GetValue("fontsize")
         key.Close()
         'レジストリキーがなければ（最初から）
         If fontname = "" Then
         Else 'ある場合は書き込まれている内容を表示
             ' An empty font name keeps the designer font.
-            TextBox1.Font = New Font(fontname, s)
+            TextBox1.Font = New Font(fontname, fontsize)
         End If
 
         Form1.WindowState = FormWindowState.Minimized
         Form1.ShowInTaskbar = False
 
-        Dim tempForm1 As New Form2
-        Dim tempForm2 As New Form3
-        Dim tempForm3 As New Form4
-        Dim tempForm4 As New Form5
-        Dim tempForm5 As New Form6
-        Dim tempForm6 As New Form7
-        Dim tempForm7 As New Form9
         dai = texts & "\" & all & ".txt"
         TextFile = New StreamReader(dai, System.Text.Encoding.GetEncoding(932))
         TextBox1.Text = TextFile.ReadToEnd
@@ -93,13 +86,13 @@ Public Class Form8
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         ' Any form number other than 3 to 7 or 9 shows Form2.
-        Dim tempForm1 As New Form2
-        Dim tempForm2 As New Form3
-        Dim tempForm3 As New Form4
-        Dim tempForm4 As New Form5
-        Dim tempForm5 As New Form6
-        Dim tempForm6 As New Form7
-        Dim tempForm7 As New Form9
+        Dim frm2 As New Form2
+        Dim frm3 As New Form3
+        Dim frm4 As New Form4
+        Dim frm5 As New Form5
+        Dim frm6 As New Form6
+        Dim frm7 As New Form7
+        Dim frm9 As New Form9
         Form1.TextBox1.Text = TextBox1.Text
         If TextBox1.Text = Label1.Text Then
             newmemo = False
@@ -109,47 +102,47 @@ Public Class Form8
 
         'フォームを作る↓
         If formNumber = 2 Then
-            tempForm1.Show()
+            frm2.Show()
         ElseIf formNumber = 3 Then
-            tempForm2.Show()
+            frm3.Show()
 
         ElseIf formNumber = 4 Then
-            tempForm3.Show()
+            frm4.Show()
 
         ElseIf formNumber = 5 Then
-            tempForm4.Show()
+            frm5.Show()
 
         ElseIf formNumber = 6 Then
-            tempForm5.Show()
+            frm6.Show()
 
         ElseIf formNumber = 7 Then
-            tempForm6.Show()
+            frm7.Show()
 
         ElseIf formNumber = 9 Then
-            tempForm7.Show()
+            frm9.Show()
         Else
-            tempForm1.Show()
+            frm2.Show()
         End If
 
         dai = texts & "\" & all & ".txt"
         ' The note's file keeps the text read at Load until the new text replaces it here.
         File.Delete(dai)
-        Dim TextFile As StreamWriter = New StreamWriter(dai, False, System.Text.Encoding.GetEncoding(932))
-        TextFile.Write(TextBox1.Text)
-        TextFile.Close()
+        Dim noteWriter As StreamWriter = New StreamWriter(dai, False, System.Text.Encoding.GetEncoding(932))
+        noteWriter.Write(TextBox1.Text)
+        noteWriter.Close()
 
         ' A log entry is appended only when logging is checked and the text actually changed.
         If Form1.ログをとるToolStripMenuItem.Checked = True And newmemo = True Then
-            Dim imcoming As String
-            imcoming = loglog + "\log.txt"
-            Dim sa As New DateTime
-            Dim TextFile2 As StreamWriter = New StreamWriter(imcoming, True, System.Text.Encoding.GetEncoding(932))
-            sa = DateTime.Now
-            TextFile2.Write(vbCrLf + "変更日")
-            TextFile2.Write(sa.ToString + vbCrLf)
-            TextFile2.Write("（変更前）" + vbCrLf + Label1.Text)
-            TextFile2.Write(vbCrLf + "（変更後）" + vbCrLf + TextBox1.Text + vbCrLf)
-            TextFile2.Close()
+            Dim logfile As String
+            logfile = loglog + "\log.txt"
+            Dim nowtime As New DateTime
+            Dim logWriter As StreamWriter = New StreamWriter(logfile, True, System.Text.Encoding.GetEncoding(932))
+            nowtime = DateTime.Now
+            logWriter.Write(vbCrLf + "変更日")
+            logWriter.Write(nowtime.ToString + vbCrLf)
+            logWriter.Write("（変更前）" + vbCrLf + Label1.Text)
+            logWriter.Write(vbCrLf + "（変更後）" + vbCrLf + TextBox1.Text + vbCrLf)
+            logWriter.Close()
         End If
 
         Form1.TextBox1.Text = ""
