@@ -30,10 +30,10 @@ Public Class Form3
     End Sub
 
     Private Sub Form3_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DoubleClick
-        Dim Form8 As New Form8()
+        Dim frm8 As New Form8()
         count = 1
         all = Label2.Text
-        Form8.Show()
+        frm8.Show()
 
         Me.Close()
     End Sub
@@ -163,10 +163,10 @@ Public Class Form3
     End Sub
 
     Private Sub Label1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Label1.DoubleClick
-        Dim Form8 As New Form8()
+        Dim frm8 As New Form8()
         count = 1
         all = Label2.Text
-        Form8.Show()
+        frm8.Show()
         Me.Close()
     End Sub
 
@@ -202,10 +202,10 @@ Public Class Form3
     End Sub
 
     Private Sub 内容の変更ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 内容の変更ToolStripMenuItem.Click
-        Dim Form8 As New Form8()
+        Dim frm8 As New Form8()
         count = 1
         all = Label2.Text
-        Form8.Show()
+        frm8.Show()
 
         Me.Close()
     End Sub
@@ -283,9 +283,9 @@ Public Class Form3
 
     Private Sub タイマーToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles タイマーToolStripMenuItem.Click
 
-        Dim Form10 As New Form10()
+        Dim frm10 As New Form10()
 
-        Form10.Show()
+        frm10.Show()
         all = Label2.Text
         Timer1.Start()
     End Sub

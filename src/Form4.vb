@@ -17,11 +17,11 @@ Public Class Form4
 
     Private Sub Form4_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DoubleClick
 
-        Dim frm4 As New Form8
+        Dim frm8 As New Form8
         ' count and all tell Form8 which note to edit before this form closes.
         count = 1
         all = Label2.Text
-        frm4.Show()
+        frm8.Show()
         Me.Close()
 
     End Sub
@@ -157,10 +157,10 @@ Public Class Form4
 
     Private Sub Label1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Label1.DoubleClick
 
-        Dim frm4 As New Form8
+        Dim frm8 As New Form8
         count = 1
         all = Label2.Text
-        frm4.Show()
+        frm8.Show()
         Me.Close()
 
     End Sub
@@ -221,10 +221,10 @@ Public Class Form4
 
 
     Private Sub 内容の変更ToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles 内容の変更ToolStripMenuItem.Click
-        Dim frm4 As New Form8
+        Dim frm8 As New Form8
         count = 1
         all = Label2.Text
-        frm4.Show()
+        frm8.Show()
         Me.Close()
     End Sub
 
@@ -320,8 +320,8 @@ Public Class Form4
 
     Private Sub タイマーToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles タイマーToolStripMenuItem.Click
 
-        Dim frm4 As New Form10
-        frm4.Show()
+        Dim frm10 As New Form10
+        frm10.Show()
         all = Label2.Text
         Timer1.Start()
     End Sub

@@ -275,8 +275,8 @@ Public Class Form5
     End Sub
 
     Private Sub タイマーToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles タイマーToolStripMenuItem.Click
-        Dim timer As New Form10
-        timer.Show()
+        Dim frm10 As New Form10
+        frm10.Show()
         all = Label2.Text
 
         ' Tick reads timertime from the registry each time, so the value written later through

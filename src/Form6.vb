@@ -10,12 +10,12 @@ Public Class Form6
     Private Declare Auto Function SetParent Lib "USER32.DLL" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As IntPtr
 
     Private Sub Form6_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DoubleClick
-        Dim form8 As New Form8
+        Dim frm8 As New Form8
         ' count and all are set before Form8 is shown, so they name this note when this form
         ' closes.
         count = 1
         all = Label2.Text
-        form8.Show()
+        frm8.Show()
         Me.Close()
     End Sub
 
@@ -165,10 +165,10 @@ Public Class Form6
     End Sub
 
     Private Sub Label1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Label1.DoubleClick
-        Dim form8 As New Form8
+        Dim frm8 As New Form8
         count = 1
         all = Label2.Text
-        form8.Show()
+        frm8.Show()
         Me.Close()
 
     End Sub
@@ -198,10 +198,10 @@ Public Class Form6
     End Sub
 
     Private Sub 内容の変更ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 内容の変更ToolStripMenuItem.Click
-        Dim form8 As New Form8
+        Dim frm8 As New Form8
         count = 1
         all = Label2.Text
-        form8.Show()
+        frm8.Show()
         Me.Close()
     End Sub
 
@@ -283,8 +283,8 @@ Public Class Form6
     End Sub
 
     Private Sub タイマーToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles タイマーToolStripMenuItem.Click
-        Dim Timer As New Form10
-        Timer.Show()
+        Dim frm10 As New Form10
+        frm10.Show()
         all = Label2.Text
 
         ' The timer starts here so that a time set in Form10 is checked without reloading the

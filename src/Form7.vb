@@ -26,13 +26,13 @@ Public Class Form7
     Private Sub Form7_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.DoubleClick
 
         '変更mode(内容変更の場合)
-        Dim form4 As New Form8
+        Dim frm8 As New Form8
         ' count = 1 and all tell Form8 to edit this note, and they must be set before Show runs
         ' Form8's load.
         count = 1
         all = CInt(Label2.Text)
         'Form8が表示された後、Form8のonLoadが開始される。
-        form4.Show()
+        frm8.Show()
         Me.Close()
     End Sub
 
@@ -172,11 +172,11 @@ Public Class Form7
     Private Sub Label1_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label1.DoubleClick
 
         '変更mode(内容変更の場合)
-        Dim form4 As New Form8
+        Dim frm8 As New Form8
         count = 1
         all = CInt(Label2.Text)
         'Form8が表示された後、Form8のonLoadが開始される。
-        form4.Show()
+        frm8.Show()
         Me.Close()
     End Sub
 
@@ -228,11 +228,11 @@ Public Class Form7
     Private Sub 内容の変更ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 内容の変更ToolStripMenuItem.Click
 
         '変更mode(内容変更の場合)
-        Dim form4 As New Form8
+        Dim frm8 As New Form8
         count = 1
         all = CInt(Label2.Text)
         'Form8が表示された後、Form8のonLoadが開始される。
-        form4.Show()
+        frm8.Show()
         Me.Close()
     End Sub
 
