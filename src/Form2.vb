@@ -68,7 +68,7 @@ Public Class Form2
         reg.Close()
 
         Dim hWndProgman As IntPtr
-        Dim hWndTray As IntPtr
+        Dim hWndWorker As IntPtr
 
 
         If Form1.TextBox2.Text = "" Then
@@ -85,13 +85,13 @@ Public Class Form2
             SetWindowPos(Me.Handle, 1, 0, 0, 0, 0, 19)
         Else
             hWndProgman = FindWindow(Nothing, "Program Manager")
-            hWndTray = FindWindow("WorkerW", Nothing)
+            hWndWorker = FindWindow("WorkerW", Nothing)
             ' If FindWindow finds no WorkerW it returns zero, IsWindowVisible then returns 0, and
             ' the note falls back to Program Manager.
-            If IsWindowVisible(hWndTray) = 0 Then
+            If IsWindowVisible(hWndWorker) = 0 Then
                 SetParent(Me.Handle, hWndProgman)
             Else
-                SetParent(Me.Handle, hWndTray)
+                SetParent(Me.Handle, hWndWorker)
             End If
         End If
 
@@ -228,11 +228,11 @@ Public Class Form2
             TopMost = False
 
             Dim hWndProgman As IntPtr = FindWindow(Nothing, "Program Manager")
-            Dim hWndTray As IntPtr = FindWindow("WorkerW", Nothing)
-            If IsWindowVisible(hWndTray) = 0 Then
+            Dim hWndWorker As IntPtr = FindWindow("WorkerW", Nothing)
+            If IsWindowVisible(hWndWorker) = 0 Then
                 SetParent(Me.Handle, hWndProgman)
             Else
-                SetParent(Me.Handle, hWndTray)
+                SetParent(Me.Handle, hWndWorker)
             End If
         End If
 

@@ -97,10 +97,10 @@ Public Class Form3
             End If
         End If
 
-        Dim val3 As String
-        val3 = 3
+        Dim FormName As String
+        FormName = 3
         reg = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & Label2.Text)
-        reg.SetValue("FormName", val3)
+        reg.SetValue("FormName", FormName)
 
         If reg.GetValue("timertime") = Nothing Then
         Else
@@ -122,17 +122,17 @@ Public Class Form3
     End Sub
 
     Private Sub この付箋を閉じるToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles この付箋を閉じるToolStripMenuItem.Click
-        Dim Output2 As String
+        Dim filepath As String
         '出力先のファイルパス
-        Output2 = texts & "\" & Label2.Text & ".txt"
+        filepath = texts & "\" & Label2.Text & ".txt"
 
-        File.Delete(Output2)
+        File.Delete(filepath)
 
         If Form1.ログをとるToolStripMenuItem.Checked = True Then
-            Dim Output5 As String
-            Output5 = loglog & "\log.txt"
+            Dim logfile As String
+            logfile = loglog & "\log.txt"
 
-            Dim sw As New StreamWriter(Output5, True, _
+            Dim sw As New StreamWriter(logfile, True, _
           System.Text.Encoding.GetEncoding(932))
             Dim dt As DateTime = DateTime.Now
             sw.Write(vbCrLf & "終了日")
@@ -246,10 +246,10 @@ Public Class Form3
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         Dim regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" & Label2.Text, True)
         Dim dt As DateTime = DateTime.Now
-        Dim myTimer As String = dt.ToString("yyyy/MM/dd HH:mm")
+        Dim todaytime As String = dt.ToString("yyyy/MM/dd HH:mm")
 
 
-        Label5.Text = myTimer
+        Label5.Text = todaytime
 
         Label6.Text = regKey.GetValue("timertime")
         If Label6.Text = "" Then

@@ -136,16 +136,16 @@ Public Class Form4
 
             Dim logfile As String = loglog & "\log.txt"
 
-            Dim en As StreamWriter
+            Dim sw As StreamWriter
             ' The log is appended in code page 932 (Shift_JIS).
-            en = New StreamWriter(logfile, True, Encoding.GetEncoding(932))
+            sw = New StreamWriter(logfile, True, Encoding.GetEncoding(932))
 
             Dim DateTimeNow1 As System.DateTime = DateTime.Now
 
-            en.Write(vbCrLf & "終了日")
-            en.Write(DateTimeNow1.ToString & vbCrLf)
-            en.Write(Label1.Text + vbCrLf)
-            en.Close()
+            sw.Write(vbCrLf & "終了日")
+            sw.Write(DateTimeNow1.ToString & vbCrLf)
+            sw.Write(Label1.Text + vbCrLf)
+            sw.Close()
         End If
 
         Registry.CurrentUser.DeleteSubKeyTree("Software\ねこまみれふせん\" & Label2.Text)

@@ -29,17 +29,17 @@ Public Class Form5
 
     Private Sub Form5_Load(sender As Object, e As EventArgs) Handles Me.Load
         ToolTip1 = New ToolTip(Me.components)
-        Dim context, fontsize As String
+        Dim fontname, fontsize As String
         Dim regist As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん", True)
 
         '保存しておいたフォントデータが変なデータだと新しい付箋はロードされません。
         '一回デフォルトフォントにしてやればロード可能になります。
-        context = regist.GetValue("fontname")
+        fontname = regist.GetValue("fontname")
         fontsize = regist.GetValue("fontsize")
-        If context = "" Then
+        If fontname = "" Then
 
         Else
-            Label1.Font = New Font(context, CSng(fontsize))
+            Label1.Font = New Font(fontname, CSng(fontsize))
         End If
 
         ' When count is 1, the note's key name comes from all. Otherwise it comes from aika.
@@ -64,7 +64,7 @@ Public Class Form5
 
         Me.ContextMenuStrip = Me.ContextMenuStrip1
 
-        Dim parent, child As IntPtr
+        Dim hWndProgman, hWndWorker As IntPtr
 
         'デスクトップに埋め込む処理である。
         IsAeroEnabled()
@@ -73,38 +73,38 @@ Public Class Form5
             'Vista以降はこれでいいかもしれない
             SetWindowPos(Me.Handle, 1, 0, 0, 0, 0, 19)
         Else
-            parent = FindWindow(Nothing, "Program Manager")
+            hWndProgman = FindWindow(Nothing, "Program Manager")
 
             'デスクトップアイコンの仮想菅理ウィンドウのハンドル
-            child = FindWindow("WorkerW", Nothing)
+            hWndWorker = FindWindow("WorkerW", Nothing)
 
             'デスクトップアイコン非表示判定
-            If IsWindowVisible(child) = 0 Then
+            If IsWindowVisible(hWndWorker) = 0 Then
                 'アイコン非表示の場合
                 '親ウィンドウをデスクトップに設定
-                SetParent(Me.Handle, parent)
+                SetParent(Me.Handle, hWndProgman)
             Else
                 'アイコン表示の場合
                 '親ウィンドウをデスクトップアイコンの仮想菅理ウィンドウに設定
-                SetParent(Me.Handle, child)
+                SetParent(Me.Handle, hWndWorker)
             End If
         End If
 
-        Dim tag As String
-        tag = CStr(5)
+        Dim FormName As String
+        FormName = CStr(5)
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" + Label2.Text)
-        reg.SetValue("FormName", tag)
+        reg.SetValue("FormName", FormName)
         If reg.GetValue("timertime") = Nothing Then
         Else
-            Dim timer As String
-            timer = DateTime.Now.ToString("yyyy/MM/dd HH:mm")
-            Dim time As String
-            time = reg.GetValue("timertime")
+            Dim todaytime As String
+            todaytime = DateTime.Now.ToString("yyyy/MM/dd HH:mm")
+            Dim timertime As String
+            timertime = reg.GetValue("timertime")
 
             ' Both strings are zero-padded "yyyy/MM/dd HH:mm", so plain string order matches time
             ' order, e.g. "09:05" < "10:00". A reminder whose minute has already passed is dropped
             ' instead of started.
-            If timer > time Then
+            If todaytime > timertime Then
                 reg.DeleteValue("timertime")
             Else
                 Timer1.Start()
@@ -218,29 +218,29 @@ Public Class Form5
     End Sub
 
     Private Sub 最背面に表示ToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles 最背面に表示ToolStripMenuItem.Click
-        Dim parent, child As IntPtr
+        Dim hWndProgman, hWndWorker As IntPtr
         IsAeroEnabled()
         If IsAeroEnabled() = True Then
             Me.TopMost = False
         Else
             Me.TopMost = False
-            parent = FindWindow(Nothing, "Program Manager")
-            child = FindWindow("WorkerW", Nothing)
+            hWndProgman = FindWindow(Nothing, "Program Manager")
+            hWndWorker = FindWindow("WorkerW", Nothing)
 
-            If IsWindowVisible(child) = 0 Then
-                SetParent(Me.Handle, parent)
+            If IsWindowVisible(hWndWorker) = 0 Then
+                SetParent(Me.Handle, hWndProgman)
             Else
-                SetParent(Me.Handle, child)
+                SetParent(Me.Handle, hWndWorker)
             End If
         End If
     End Sub
 
     Private Sub Timer1_Tick(sender As System.Object, e As System.EventArgs) Handles Timer1.Tick
         Dim regs As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" + Label2.Text, True)
-        Dim tag As String
-        Dim tage As DateTime = DateTime.Now
-        tag = tage.ToString("yyyy/MM/dd HH:mm")
-        Label5.Text = tag
+        Dim todaytime As String
+        Dim nowtime As DateTime = DateTime.Now
+        todaytime = nowtime.ToString("yyyy/MM/dd HH:mm")
+        Label5.Text = todaytime
         Label6.Text = regs.GetValue("timertime")
 
         ' When no timer is set, the tooltip is left unchanged.

@@ -23,14 +23,14 @@ Public Class Form6
 
         '変数宣言
         ToolTip1 = New ToolTip(Me.components)
-        Dim br As RegistryKey
+        Dim regRoot As RegistryKey
         Dim fontname, fontsize As String
 
-        br = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん", True)
+        regRoot = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん", True)
 
         Dim FormName As String
-        fontname = br.GetValue("fontname")
-        fontsize = br.GetValue("fontsize")
+        fontname = regRoot.GetValue("fontname")
+        fontsize = regRoot.GetValue("fontsize")
         If fontname = "" Then
         Else
             Label1.Font = New System.Drawing.Font(fontname, fontsize)
@@ -105,9 +105,9 @@ Public Class Form6
             ' stored timertime must keep exactly this format.
             If TimerStr > TimerStr2 Then
                 '期間が過ぎていたとき
-                Dim moji As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" + Label2.Text, True)
-                moji.SetValue("timertime", "")
-                moji.Close()
+                Dim noteKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" + Label2.Text, True)
+                noteKey.SetValue("timertime", "")
+                noteKey.Close()
             Else
                 Timer1.Start()
             End If
@@ -126,7 +126,7 @@ Public Class Form6
         If Form1.ログをとるToolStripMenuItem.Checked = True Then
 
             Dim LogFile As String
-            Dim CD As DateTime
+            Dim nowtime As DateTime
 
             LogFile = loglog + "\" + "log.txt"
 
@@ -135,10 +135,10 @@ Public Class Form6
             (LogFile, True, System.Text.Encoding.GetEncoding(932))
 
             '現在日時取得
-            CD = DateTime.Now
+            nowtime = DateTime.Now
 
             sw.Write(vbCrLf + "終了日")
-            sw.Write(CD.ToString() + vbCrLf)
+            sw.Write(nowtime.ToString() + vbCrLf)
             sw.Write(Label1.Text + vbCrLf)
 
             sw.Close()
@@ -242,7 +242,7 @@ Public Class Form6
 
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick
 
-        Dim moji5 As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" + Label2.Text, True)
+        Dim noteKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" + Label2.Text, True)
         Dim DTime As DateTime = DateTime.Now
         Dim TimerStr As String
         TimerStr = DTime.ToString("yyyy/MM/dd HH:mm")
@@ -251,7 +251,7 @@ Public Class Form6
         Label5.Text = TimerStr
         ' timertime is read from the registry on every tick, so a time saved after the timer
         ' started is still picked up.
-        Label6.Text = moji5.GetValue("timertime")
+        Label6.Text = noteKey.GetValue("timertime")
 
         If Label6.Text = "" Then
         Else
@@ -276,10 +276,10 @@ Public Class Form6
                 Me.Activate()
                 Me.TopMost = True
             End If
-            moji5.DeleteValue("timertime")
+            noteKey.DeleteValue("timertime")
             MsgBox("タイマーで設定した時間が来ました。")
         End If
-        moji5.Close()
+        noteKey.Close()
     End Sub
 
     Private Sub タイマーToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles タイマーToolStripMenuItem.Click

@@ -42,17 +42,17 @@ Public Class Form7
         ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
 
         'フォントの設定があればそのまま設定
-        Dim result, fontsize As String
+        Dim fontname, fontsize As String
 
         Dim regkey As RegistryKey
         regkey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん", True)
-        result = CType(regkey.GetValue("fontname"), String)
+        fontname = CType(regkey.GetValue("fontname"), String)
         fontsize = CType(regkey.GetValue("fontsize"), String)
 
         ' Without a saved font name, the designer font is kept.
-        If result = "" Then
+        If fontname = "" Then
         Else
-            Label1.Font = New Font(result, CType(fontsize, Single))
+            Label1.Font = New Font(fontname, CType(fontsize, Single))
         End If
 
         'ファイルあった場合処理
@@ -147,15 +147,15 @@ Public Class Form7
         'ログを書くかどうか
         If Form1.ログをとるToolStripMenuItem.Checked Then
             ' The log is appended in code page 932 (Shift_JIS).
-            Dim logdelname As String = loglog & "\" & "log" & ".txt"
+            Dim logfile As String = loglog & "\" & "log" & ".txt"
             '新しくバッファ作成
-            Dim sw As New System.IO.StreamWriter(logdelname, True, System.Text.Encoding.GetEncoding(932))
+            Dim sw As New System.IO.StreamWriter(logfile, True, System.Text.Encoding.GetEncoding(932))
 
-            Dim datename As DateTime
-            datename = DateTime.Now
+            Dim nowtime As DateTime
+            nowtime = DateTime.Now
             'ファイルに書き込む 終了日
             sw.Write(vbNewLine & "終了日")
-            sw.Write(datename.ToString & vbNewLine)
+            sw.Write(nowtime.ToString & vbNewLine)
             sw.Write(Label1.Text & vbNewLine)
             'ファイルを閉じる
             sw.Close()

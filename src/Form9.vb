@@ -108,23 +108,23 @@ Public Class Form9
                 SetParent(Me.Handle, hwndWorker)
             End If
         End If
-        Dim strB As String
-        strB = 9
+        Dim FormName As String
+        FormName = 9
         '*********************************************************************
         '付箋に番号をつける
         '********************************************************************
         'レジストリを操作する
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & Label2.Text)
         '自分の番号を書き込む
-        reg.SetValue("FormName", strB)
+        reg.SetValue("FormName", FormName)
         'タイマー設定されている場合はタイマーを再スタートする
         If reg.GetValue("timertime") = Nothing Then
         Else
             Dim strDate, strTimer2 As String
-            Dim aika As Date
+            Dim nowtime As Date
 
-            aika = Date.Now
-            strDate = aika.ToString("yyyy/MM/dd HH:mm")
+            nowtime = Date.Now
+            strDate = nowtime.ToString("yyyy/MM/dd HH:mm")
             strTimer2 = reg.GetValue("timertime")
             ' Both sides use the zero-padded "yyyy/MM/dd HH:mm" layout, so string order matches
             ' time order. A reminder from an earlier minute is dropped, and one due this same
@@ -273,11 +273,11 @@ Public Class Form9
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         Dim keyCU As RegistryKey
         Dim strDate As String
-        Dim aika As Date
+        Dim nowtime As Date
         'レジストリを操作する
         keyCU = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん\" & Label2.Text, True)
-        aika = Date.Now
-        strDate = aika.ToString("yyyy/MM/dd HH:mm")
+        nowtime = Date.Now
+        strDate = nowtime.ToString("yyyy/MM/dd HH:mm")
         Label5.Text = strDate
         ' A missing value gives empty text, which skips the tooltip and never matches the clock.
         Label6.Text = keyCU.GetValue("timertime")
