@@ -50,8 +50,7 @@ Public Class Form3
         If name = "" Then
         Else
             ' The font is applied only when a name is stored. The size must then parse as Single.
-            Label1.Font = New Font(name _
-            , CSng(size))
+            Label1.Font = New Font(name, CSng(size))
         End If
 
        
@@ -81,7 +80,7 @@ Public Class Form3
             ' In Win32 terms, 1 is HWND_BOTTOM and 3 Or 16 is SWP_NOSIZE, SWP_NOMOVE and
             ' SWP_NOACTIVATE. The note drops to the bottom without moving, resizing or taking
             ' focus.
-            Call SetWindowPos(Me.Handle.ToInt32, 1, 0, 0, 0, 0, 3 Or 16)
+            Call SetWindowPos(Me.Handle, 1, 0, 0, 0, 0, 3 Or 16)
         Else
             Dim hFolder As IntPtr
             Dim hWorker As IntPtr

@@ -38,7 +38,7 @@ Public Class Form4
         fontname = regsub.GetValue("fontname")
         fontsize = regsub.GetValue("fontsize")
 
-        If fontname = ("") Then
+        If fontname = "" Then
 
         Else
             Label1.Font = New System.Drawing.Font(fontname, fontsize)
@@ -60,7 +60,7 @@ Public Class Form4
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & Label2.Text)
         reg.Close()
 
-        If Form1.TextBox2.Text = ("") Then
+        If Form1.TextBox2.Text = "" Then
 
         Else
             Me.StartPosition = FormStartPosition.Manual
@@ -284,7 +284,7 @@ Public Class Form4
 
         Label6.Text = regsub.GetValue("timertime", "")
 
-        If Label6.Text = ("") Then
+        If Label6.Text = "" Then
         Else
             ToolTip1.SetToolTip(Me.Label1, "タイマー設定時間 " & Label6.Text)
         End If
@@ -292,7 +292,7 @@ Public Class Form4
         ' The alarm fires only when the current minute text exactly equals the stored time. The
         ' two strings must keep the same format.
         If Label5.Text = Label6.Text Then
-            Timer1.Enabled = (False)
+            Timer1.Enabled = False
             Call IsAeroEnabled()
 
             If IsAeroEnabled() = True Then

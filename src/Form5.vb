@@ -22,7 +22,7 @@ Public Class Form5
     Private Sub Form5_DoubleClick(sender As Object, e As EventArgs) Handles Me.DoubleClick
         Dim frm8 As New Form8
         count = 1
-        all = Label2.Text()
+        all = Label2.Text
         frm8.Show()
         Me.Close()
     End Sub
@@ -91,7 +91,7 @@ Public Class Form5
         End If
 
         Dim FormName As String
-        FormName = CStr(5)
+        FormName = 5
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" + Label2.Text)
         reg.SetValue("FormName", FormName)
         If reg.GetValue("timertime") = Nothing Then
@@ -161,7 +161,7 @@ Public Class Form5
     Private Sub Label1_DoubleClick(sender As Object, e As EventArgs) Handles Label1.DoubleClick
         Dim frm8 As New Form8
         count = 1
-        all = Label2.Text()
+        all = Label2.Text
         frm8.Show()
         Me.Close()
     End Sub
@@ -201,7 +201,7 @@ Public Class Form5
     Private Sub 内容の変更ToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles 内容の変更ToolStripMenuItem.Click
         Dim frm8 As New Form8
         count = 1
-        all = Label2.Text()
+        all = Label2.Text
         frm8.Show()
         Me.Close()
     End Sub
@@ -246,7 +246,7 @@ Public Class Form5
         ' When no timer is set, the tooltip is left unchanged.
         If Label6.Text = "" Then
         Else
-            ToolTip1.SetToolTip(Label1, "タイマー設定時間 " + (Label6.Text))
+            ToolTip1.SetToolTip(Label1, "タイマー設定時間 " + Label6.Text)
         End If
 
 

@@ -30,7 +30,7 @@ Public Class Form7
         ' count = 1 and all tell Form8 to edit this note, and they must be set before Show runs
         ' Form8's load.
         count = 1
-        all = CInt(Label2.Text)
+        all = Label2.Text
         'Form8が表示された後、Form8のonLoadが開始される。
         frm8.Show()
         Me.Close()
@@ -46,8 +46,8 @@ Public Class Form7
 
         Dim regkey As RegistryKey
         regkey = Registry.CurrentUser.OpenSubKey("Software\ねこまみれふせん", True)
-        fontname = CType(regkey.GetValue("fontname"), String)
-        fontsize = CType(regkey.GetValue("fontsize"), String)
+        fontname = regkey.GetValue("fontname")
+        fontsize = regkey.GetValue("fontsize")
 
         ' Without a saved font name, the designer font is kept.
         If fontname = "" Then
@@ -89,14 +89,14 @@ Public Class Form7
         If IsAeroEnabled() Then
             ' 1 places the window at the bottom of the z-order; 19 is 1 + 2 + 16, keeping its size
             ' and position without activating it.
-            SetWindowPos(CInt(Me.Handle), 1, 0, 0, 0, 0, 19)
+            SetWindowPos(Me.Handle, 1, 0, 0, 0, 0, 19)
         Else 'デスクトップに張り付く
             '1.フォルダビューの上
             Dim pm As IntPtr = FindWindow(Nothing, "Program Manager")
             '2.フォルダビューの下
             Dim wk As IntPtr = FindWindow("WorkerW", Nothing)
             ' 0 means WorkerW is hidden, so the note is attached to Program Manager instead.
-            If IsWindowVisible(CInt(wk)) = 0 Then
+            If IsWindowVisible(wk) = 0 Then
                 'デスクトップにICONがある
                 SetParent(Me.Handle, pm)
             Else
@@ -106,7 +106,7 @@ Public Class Form7
         End If
 
         'タイマーのため
-        Dim formno As String = CStr(7)
+        Dim formno As String = 7
 
         Dim nowtimestring As String
         Dim timerstring As String
@@ -121,7 +121,7 @@ Public Class Form7
             Dim nowtime As Date
             nowtime = DateTime.Now
             nowtimestring = nowtime.ToString("yyyy/MM/dd HH:mm")
-            timerstring = CStr(reg.GetValue("timertime"))
+            timerstring = reg.GetValue("timertime")
 
 
             ' The times are zero-padded and ordered from year down to minute, so comparing them as
@@ -174,7 +174,7 @@ Public Class Form7
         '変更mode(内容変更の場合)
         Dim frm8 As New Form8
         count = 1
-        all = CInt(Label2.Text)
+        all = Label2.Text
         'Form8が表示された後、Form8のonLoadが開始される。
         frm8.Show()
         Me.Close()
@@ -230,7 +230,7 @@ Public Class Form7
         '変更mode(内容変更の場合)
         Dim frm8 As New Form8
         count = 1
-        all = CInt(Label2.Text)
+        all = Label2.Text
         'Form8が表示された後、Form8のonLoadが開始される。
         frm8.Show()
         Me.Close()
@@ -244,7 +244,7 @@ Public Class Form7
             Me.TopMost = True
         Else
             ' A null parent makes the note a top-level window again, so TopMost can take effect.
-            SetParent(Me.Handle, CType(Nothing, IntPtr))
+            SetParent(Me.Handle, IntPtr.Zero)
             Me.TopMost = True
         End If
 
@@ -260,7 +260,7 @@ Public Class Form7
             Dim pm As IntPtr = FindWindow(Nothing, "Program Manager")
             '2.フォルダビューの下
             Dim wk As IntPtr = FindWindow("WorkerW", Nothing)
-            If IsWindowVisible(CInt(wk)) = 0 Then
+            If IsWindowVisible(wk) = 0 Then
                 'デスクトップにICONがある
                 SetParent(Me.Handle, pm)
             Else
@@ -284,7 +284,7 @@ Public Class Form7
         Label5.Text = nowtimestring
         ' When the value is missing, the label ends up empty, which never equals a time and leaves
         ' the tooltip unchanged.
-        Label6.Text = CType(regkey.GetValue("timertime"), String)
+        Label6.Text = regkey.GetValue("timertime")
 
         'ツールチップ設定
         If Label6.Text = "" Then
@@ -305,7 +305,7 @@ Public Class Form7
                 Me.Activate()
                 Me.TopMost = True
             Else
-                SetParent(Me.Handle, CType(Nothing, IntPtr))
+                SetParent(Me.Handle, IntPtr.Zero)
                 Me.Activate()
                 Me.TopMost = True
             End If
@@ -324,7 +324,7 @@ Public Class Form7
     Private Sub タイマーToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles タイマーToolStripMenuItem.Click
         Dim frm10 As New Form10
         frm10.Show()
-        all = CInt(Label2.Text)
+        all = Label2.Text
         Timer1.Start()
     End Sub
 End Class

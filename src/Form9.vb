@@ -20,7 +20,7 @@ Public Class Form9
         count = 1
         ' The number is handed over in all before closing, so Form8 knows which note it is
         ' editing.
-        all = CInt(Label2.Text)
+        all = Label2.Text
         f.Show()
         Me.Close()
 
@@ -50,7 +50,7 @@ Public Class Form9
         ' An empty font name keeps the designer font.
         If strfont = "" Then
         Else
-            Label1.Font = New Font(strfont, (strsize))
+            Label1.Font = New Font(strfont, strsize)
         End If
 
 
@@ -173,7 +173,7 @@ Public Class Form9
         'ダブルクリックしたとき内容の変更画面にする
         Dim f As New Form8
         count = 1
-        all = CInt(Label2.Text)
+        all = Label2.Text
         f.Show()
         Me.Close()
     End Sub
@@ -185,10 +185,10 @@ Public Class Form9
         'フォームの位置座標を変数に代入→レジストリに保存
         '*******************************************************
 
-        locaX = CStr(Me.Location.X)
+        locaX = Me.Location.X
         ' Hidden Label3 and Label4 mirror the coordinates saved below.
         Label3.Text = locaX
-        locaY = CStr(Me.Location.Y)
+        locaY = Me.Location.Y
         Label4.Text = locaY
         'レジストリを操作する
         reg = Registry.CurrentUser.CreateSubKey("Software\ねこまみれふせん\" & Label2.Text)
@@ -223,7 +223,7 @@ Public Class Form9
     Private Sub 内容の変更ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 内容の変更ToolStripMenuItem.Click
         Dim f As New Form8
         count = 1
-        all = CInt(Label2.Text)
+        all = Label2.Text
         f.Show()
         Me.Close()
     End Sub
@@ -324,7 +324,7 @@ Public Class Form9
         f.Show()
         ' Form10 reads this note's number from all. The timer starts now because each tick rereads
         ' timertime from the registry.
-        all = CInt(Label2.Text)
+        all = Label2.Text
         Timer1.Start()
 
     End Sub
