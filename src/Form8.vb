@@ -135,7 +135,7 @@ Public Class Form8
         If Form1.ログをとるToolStripMenuItem.Checked = True And newmemo = True Then
             Dim logfile As String
             logfile = loglog + "\log.txt"
-            Dim nowtime As New DateTime
+            Dim nowtime As DateTime
             Dim logWriter As StreamWriter = New StreamWriter(logfile, True, System.Text.Encoding.GetEncoding(932))
             nowtime = DateTime.Now
             logWriter.Write(vbCrLf + "変更日")
